@@ -35,6 +35,7 @@ Public Module FunctionHelper
             Loop
         End If
         oReader.Close()
+        If oMatch.Success = False Then strRuleBase = Nothing 'No area code of the country matched.
 
         Return strRuleBase
     End Function

@@ -37,6 +37,7 @@ Public Class DatabaseTests
             Execute(db, "INSERT INTO DialRules_Local (CountryID, AreaCode, LocalNumber) VALUES ('TA', @p0, @p1), ('TA', @p2, @p3), ('TA', @p4, @p5)",
                     "^\+442", "[2-9]\d{7}", "^\+441", "[2-9]\d{6}", "^\+44", "\d{10}")
             Assert.Equal("[2-9]\d{6}", FunctionHelper.GetLocalRuleBase("TA", "44", "161", db))
+            Assert.Null(FunctionHelper.GetLocalRuleBase("TA", "33", "1", db))
             Assert.Null(FunctionHelper.GetLocalRuleBase("TB", "44", "161", db))
         End Using
     End Sub
