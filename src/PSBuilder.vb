@@ -33,6 +33,7 @@ Public Module PSBuilder
 
         If strGWType = "MSTeams" And Not strRuleType = "RouteOnly" Then
             strExtensions = vbCrLf + vbTab + "$ExtNR = @()" + vbCrLf +
+            vbTab + "$ExtDPParent = $DPParent" + vbCrLf +
             vbTab + "If ($DPParent -ne 'Global') {" + vbCrLf +
             vbTab + vbTab + "# Prompt user if they want to apply extension norm rules to the Global dialplan." + vbCrLf +
             vbTab + vbTab + "Write-Host" + vbCrLf +
@@ -168,8 +169,7 @@ Public Module PSBuilder
         Next
 
         If strGWType = "MSTeams" And Not strRuleType = "RouteOnly" Then
-            strExtensions = strExtensions + vbTab + "Set-CsTenantDialPlan -Identity $ExtDPParent -NormalizationRules @{add=$ExtNR}" + vbCrLf +
-            vbTab + "Set-CsTenantDialPlan -Identity $DPParent -NormalizationRules @{add=$ExtNR}" + vbCrLf
+            strExtensions = strExtensions + vbTab + "Set-CsTenantDialPlan -Identity $ExtDPParent -NormalizationRules @{add=$ExtNR}" + vbCrLf
         End If
 
         Return strExtensions

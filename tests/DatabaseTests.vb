@@ -75,6 +75,11 @@ Public Class DatabaseTests
                 End While
             End Using
             Assert.Equal({"Sales +1425555 1100 1199 True False False 3", "Internal-1 +1425555 5000 NULL False True False 0", "Conf +1425556 300 399 False False True 0"}, rows)
+
+            ' Teams applies the rules once, to the dial plan the user chose for them.
+            Dim teams = PSBuilder.BuildPSExtensions("SO", "WA", ruleset, "NormOnly", "MSTeams", "Internal", "No", "Norm", "Local", "for", "Remove", "calls from", "Seattle", "Route for", "", form, db)
+            Assert.Contains("Set-CsTenantDialPlan -Identity $ExtDPParent -NormalizationRules @{add=$ExtNR}", teams)
+            Assert.DoesNotContain("Set-CsTenantDialPlan -Identity $DPParent", teams)
         End Using
     End Sub
 
