@@ -76,10 +76,16 @@ Public Module FunctionHelper
         Dim strPassword = File.ReadAllText("/app/codesign/keypass.txt")
         Dim Proc As Process = Nothing
 
-        Proc = Process.Start("/bin/bash", "jsign --certfile /app/codesign/kl_codesign.spc --keyfile /app/codesign/kl_codesign.pvk --keypass " & strPassword & " --tsaurl http://timestamp.digicert.com --replace --encoding ISO-8859-1 " & QuoteArgument(strFolderName & "/" & strFileName))
-        Proc.WaitForExit(7000)
+        Dim oStartInfo As New ProcessStartInfo("/bin/bash", "jsign --certfile /app/codesign/kl_codesign.spc --keyfile /app/codesign/kl_codesign.pvk --keypass env:JSIGN_KEYPASS --tsaurl http://timestamp.digicert.com --replace --encoding ISO-8859-1 " & QuoteArgument(strFolderName & "/" & strFileName))
+        oStartInfo.UseShellExecute = False
+        oStartInfo.EnvironmentVariables("JSIGN_KEYPASS") = strPassword.TrimEnd(vbCr, vbLf) 'Handed in the environment, not on the command line, where any user could read it.
+        Proc = Process.Start(oStartInfo)
+        Proc.WaitForExit()
+        Dim iExitCode As Integer = Proc.ExitCode
 
+        Proc.Dispose()
         Proc = Nothing
+        If iExitCode <> 0 Then Throw New Exception("jsign could not sign " & strFolderName & "/" & strFileName)
     End Function
 
     Private Function QuoteArgument(ByVal strValue As String) As String

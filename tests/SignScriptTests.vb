@@ -21,6 +21,7 @@ Public Class SignScriptTests
         Assert.True(verify.ExitCode = 0, report)
         Assert.Contains("Timestamp Server Signature verification: ok", report)
         Assert.Contains("Signature verification: ok", report)
+        Assert.ThrowsAny(Of Exception)(Sub() FunctionHelper.SignScript(folder, "missing.ps1"))
         Directory.Delete(folder, True)
     End Sub
 End Class
