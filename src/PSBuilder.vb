@@ -7,12 +7,12 @@ Public Module PSBuilder
 
         Dim strExtensions As String = ""
         Dim iExtNum As Integer = 0
-        Dim strExtName, strExtDigits, strBase, strExtStart, strExtEnd, strDID, strExt, strExtSuffix, strSingleNum, strLyncOnly, strExtStartx, strExtStartxLen, strAfterExtStartxLen As String
+        Dim strExtName, strExtDigits, strBase, strExtStart, strExtEnd, strDID, strExt, strExtSuffix, strSingleNum, strLyncOnly, strExtStartx, strExtEndSeparator, strTranslationTail As String
         Dim strExtension, strExtPattern, strExtStrip As String
         Dim iExtCount As Integer = 0
         Dim strDPType As String
         Dim strDPName As String
-        Dim strnREX As Object
+        Dim objExtEnd As Object
         Dim strExtDP As String
         Dim strNRPrefix As String
         Dim strNRSuffix As String
@@ -93,12 +93,12 @@ Public Module PSBuilder
                 If strSingleNum = "Yes" Or strExtEnd = "" Then
                     strExtStart = strExtStartx
                     strExtEnd = ""
-                    strExtStartxLen = ""
-                    strAfterExtStartxLen = PSSingleQuoted(strExtStartx) & "'"
+                    strExtEndSeparator = ""
+                    strTranslationTail = PSSingleQuoted(strExtStartx) & "'"
                 Else
                     strExtStart = RegexBuilder.RegexRange(strExtStartx, strExtEnd)
-                    strExtStartxLen = " - x"
-                    strAfterExtStartxLen = "$1'"
+                    strExtEndSeparator = " - x"
+                    strTranslationTail = "$1'"
                 End If
 
                 If strDID = "Yes" And Not Len(strExtStartx) = CInt(strExtDigits) And Not strSingleNum = "Yes" Then
@@ -117,18 +117,18 @@ Public Module PSBuilder
                     If Not strDID = "Yes" Then 'Normalization data for dial plan based rules
                         strExtensions = strExtensions + strNRPrefix + "New-CsVoiceNormalizationRule -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Parent " + strDPName + " -Pattern '^(\" + PSSingleQuoted(Replace(strBase, "+", "+?")) + "\D+)?" + PSSingleQuoted(strExtension) + "$' -Translation '" + PSSingleQuoted(strBase) + strExtSuffix + If(strExtEnd = "", PSSingleQuoted(strExtStartx), "$2") + "' -IsInternalExtension:$TRUE -Priority 0" + strNRSuffix + " -Description """ + strNormRules + " " + PSDoubleQuoted(strExtName) + " (x" + PSDoubleQuoted(strExtStartx) + " - x" + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """" + strExtDP + vbCrLf
                     Else
-                        strExtensions = strExtensions + strNRPrefix + "New-CsVoiceNormalizationRule -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Parent " + strDPName + " -Pattern '^" + PSSingleQuoted(strExtension) + "$' -Translation '" + PSSingleQuoted(strBase) + strExtSuffix + strAfterExtStartxLen + " -IsInternalExtension:$TRUE -Priority 0" + strNRSuffix + " -Description """ + strNormRules + " " + PSDoubleQuoted(strExtName) + " (x" + PSDoubleQuoted(strExtStartx) + strExtStartxLen + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """" + strExtDP + vbCrLf
+                        strExtensions = strExtensions + strNRPrefix + "New-CsVoiceNormalizationRule -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Parent " + strDPName + " -Pattern '^" + PSSingleQuoted(strExtension) + "$' -Translation '" + PSSingleQuoted(strBase) + strExtSuffix + strTranslationTail + " -IsInternalExtension:$TRUE -Priority 0" + strNRSuffix + " -Description """ + strNormRules + " " + PSDoubleQuoted(strExtName) + " (x" + PSDoubleQuoted(strExtStartx) + strExtEndSeparator + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """" + strExtDP + vbCrLf
                     End If
                     If Not String.IsNullOrEmpty(strExtEnd) Then 'Store a database null if no extension end was given
-                        strnREX = strExtEnd
+                        objExtEnd = strExtEnd
                     Else
-                        strnREX = DBNull.Value
+                        objExtEnd = DBNull.Value
                     End If
-                    Dim strExtensionDigits As Object
+                    Dim objExtDigits As Object
                     If String.IsNullOrEmpty(strExtDigits) Then 'Store a database null if no extension digits were given
-                        strExtensionDigits = DBNull.Value
+                        objExtDigits = DBNull.Value
                     Else
-                        strExtensionDigits = CInt(strExtDigits)
+                        objExtDigits = CInt(strExtDigits)
                     End If
                     ' Add extension rule to database. The parameters are bound in the same order as they are called. The initializing parameters are essentially just mapping out the parameters and the SQL statement to use.
                     Dim sqlAddExt As String = "INSERT INTO Extensions (RulesetID, Name, BaseNum, ExtStart, ExtEnd, DID, SingleNum, LyncOnly, ExtDigits) VALUES (@RuleSetID, @ExtName, @BaseNum, @ExtStart, @ExtEnd, @DID, @SingleNum, @LyncOnly, @ExtDigits);"
@@ -138,30 +138,30 @@ Public Module PSBuilder
                     cmdAddExt.Parameters.AddWithValue("@ExtName", strExtName + strExt)
                     cmdAddExt.Parameters.AddWithValue("@BaseNum", strBase)
                     cmdAddExt.Parameters.AddWithValue("@ExtStart", strExtStartx)
-                    cmdAddExt.Parameters.AddWithValue("@ExtEnd", strnREX)
+                    cmdAddExt.Parameters.AddWithValue("@ExtEnd", objExtEnd)
                     cmdAddExt.Parameters.AddWithValue("@DID", FunctionHelper.ConvBool(strDID))
                     cmdAddExt.Parameters.AddWithValue("@SingleNum", FunctionHelper.ConvBool(strSingleNum))
                     cmdAddExt.Parameters.AddWithValue("@LyncOnly", FunctionHelper.ConvBool(strLyncOnly))
-                    cmdAddExt.Parameters.AddWithValue("@ExtDigits", strExtensionDigits)
-                    Dim iAddExtRows As Integer = cmdAddExt.ExecuteNonQuery() ' Execute the command.
+                    cmdAddExt.Parameters.AddWithValue("@ExtDigits", objExtDigits)
+                    cmdAddExt.ExecuteNonQuery() ' Execute the command.
                 End If
 
                 If strRuleType = "RouteOnly" Or strRuleType = "All" Then
                     If Not strSimpleRules = "Yes" And Not strSingleNum = "Yes" And Not strLyncOnly = "Yes" Then
-                        strExtensions = strExtensions + "New-Cs" + strDPType + "VoiceRoute -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -" + strDPType + "PstnUsages """ + strNamePrefix + "-" + strLocal + """ -" + strDPType + "PstnGatewayList $PSTNGW.Identity -NumberPattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(strExtPattern) + "$' -Priority 0 -Description """ + PSDoubleQuoted(strExtName) + " " + strRouteFor + " " + PSDoubleQuoted(strBase) + " (x" + PSDoubleQuoted(strExtStartx) + strExtStartxLen + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """" + " | Out-Null" + vbCrLf
+                        strExtensions = strExtensions + "New-Cs" + strDPType + "VoiceRoute -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -" + strDPType + "PstnUsages """ + strNamePrefix + "-" + strLocal + """ -" + strDPType + "PstnGatewayList $PSTNGW.Identity -NumberPattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(strExtPattern) + "$' -Priority 0 -Description """ + PSDoubleQuoted(strExtName) + " " + strRouteFor + " " + PSDoubleQuoted(strBase) + " (x" + PSDoubleQuoted(strExtStartx) + strExtEndSeparator + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """" + " | Out-Null" + vbCrLf
                     End If
-                    Dim arrSingle As String
+                    Dim strTransPattern As String
                     If strSingleNum = "Yes" Then
-                        arrSingle = strExtStartx
-                        strAfterExtStartxLen = PSSingleQuoted(strExtPattern) + "'"
+                        strTransPattern = strExtStartx
+                        strTranslationTail = PSSingleQuoted(strExtPattern) + "'"
 
                     Else
-                        arrSingle = strExtPattern
+                        strTransPattern = strExtPattern
                     End If
                     If Not strLyncOnly = "Yes" And strGWType = "Skype4B" Then
-                        strExtensions = strExtensions + "New-CSOutboundTranslationRule -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Parent $PSTNGW.Identity -Pattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(arrSingle) + "$' -Translation '" + PSSingleQuoted(strExtStrip) + strAfterExtStartxLen + " -Priority 0 -Description """ + strRemove + " " + PSDoubleQuoted(strBase) + " " + strFor + " " + PSDoubleQuoted(strExtName) + " " + strCallsFrom + " " + strLocationName + " (x" + PSDoubleQuoted(strExtStartx) + strExtStartxLen + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """ | Out-Null" + vbCrLf + vbCrLf
+                        strExtensions = strExtensions + "New-CSOutboundTranslationRule -Name """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Parent $PSTNGW.Identity -Pattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(strTransPattern) + "$' -Translation '" + PSSingleQuoted(strExtStrip) + strTranslationTail + " -Priority 0 -Description """ + strRemove + " " + PSDoubleQuoted(strBase) + " " + strFor + " " + PSDoubleQuoted(strExtName) + " " + strCallsFrom + " " + strLocationName + " (x" + PSDoubleQuoted(strExtStartx) + strExtEndSeparator + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """ | Out-Null" + vbCrLf + vbCrLf
                     ElseIf Not strLyncOnly = "Yes" And strGWType = "MSTeams" Then
-                        strExtensions = strExtensions + "New-CsTeamsTranslationRule -Identity """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Pattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(arrSingle) + "$' -Translation '" + PSSingleQuoted(strExtStrip) + strAfterExtStartxLen + " -Description """ + strRemove + " " + PSDoubleQuoted(strBase) + " " + strFor + " " + PSDoubleQuoted(strExtName) + " " + strCallsFrom + " " + strLocationName + " (x" + PSDoubleQuoted(strExtStartx) + strExtStartxLen + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """ | Out-Null" + vbCrLf + "$OutboundPSTNNumberTranslations.Insert(0,""" + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """)" + vbCrLf + vbCrLf
+                        strExtensions = strExtensions + "New-CsTeamsTranslationRule -Identity """ + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """ -Pattern '^\" + PSSingleQuoted(strBase) + strExtSuffix + PSSingleQuoted(strTransPattern) + "$' -Translation '" + PSSingleQuoted(strExtStrip) + strTranslationTail + " -Description """ + strRemove + " " + PSDoubleQuoted(strBase) + " " + strFor + " " + PSDoubleQuoted(strExtName) + " " + strCallsFrom + " " + strLocationName + " (x" + PSDoubleQuoted(strExtStartx) + strExtEndSeparator + PSDoubleQuoted(strExtEnd) + ")" + strCopyright + """ | Out-Null" + vbCrLf + "$OutboundPSTNNumberTranslations.Insert(0,""" + strNamePrefix + "-" + PSDoubleQuoted(strExtName) + strExt + """)" + vbCrLf + vbCrLf
                     End If
 
                 End If
@@ -245,7 +245,7 @@ Public Module PSBuilder
         cmdUpdateCallPark.Parameters.AddWithValue("@Start", strStart)
         cmdUpdateCallPark.Parameters.AddWithValue("@End", strEnd)
         cmdUpdateCallPark.Parameters.AddWithValue("@RuleSetID", iRulesetID)
-        Dim iRows As Integer = cmdUpdateCallPark.ExecuteNonQuery
+        cmdUpdateCallPark.ExecuteNonQuery()
         Return strCallPark
     End Function
 
