@@ -7,16 +7,16 @@ Public Module NANPABuilder
     Public Function GetNANPACountryAC(ByVal strCountryID As String, ByVal strGWType As String, ByVal iExtAccessNum As String, ByVal strCallerID As String, ByVal strNamePrefix As String, ByVal DBO As MySqlConnection) As String
         Dim arrCache(0, 0)
         Dim oNPAList As StringDictionary
-        Dim strNPA, strNXX, strNPA110, iPrefix2 As String
+        Dim strNPA, strRange1 As String
         Dim strQuery As String
         Dim oCmd As MySqlCommand
         Dim oReader As MySqlDataReader
         Dim iCount As Integer
         Dim iPrefix1 As Integer
-        Dim iPrefix2Int As Integer = 0
+        Dim iPrefix2 As Integer = 0
         Dim oAllNXX As StringDictionary
         Dim iNPACount As Integer
-        Dim str2DigitRange, strRange2, strRange3, strMultiRange2, strMultiRange3, strMultiRange110 As String
+        Dim str2DigitRange, strRange2, strRange3, strMultiRange2, strMultiRange3 As String
         Dim strFinal As String = ""
         Dim bSkipRangeCheck As Boolean
 
@@ -37,22 +37,19 @@ Public Module NANPABuilder
 
         ReDim arrCache(2, 0)
         For iPrefix1 = 2 To 9
-            strMultiRange110 = ""
             strRange2 = ""
             str2DigitRange = ""
-            strNXX = ""
-            For iPrefix2Int = 0 To 9
-                iPrefix2 = ""
+            For iPrefix2 = 0 To 9
+                strRange1 = ""
                 For iNPACount = 0 To 9
-                    If oNPAList.ContainsKey(iPrefix1 & iPrefix2Int & iNPACount) = True Then
-                        iPrefix2 = AddToRange(iPrefix2, iNPACount)
+                    If oNPAList.ContainsKey(iPrefix1 & iPrefix2 & iNPACount) = True Then
+                        strRange1 = AddToRange(strRange1, iNPACount)
                     End If
                 Next
-                strNPA110 = iPrefix2
-                Build10LevelRange(iPrefix2, strRange2, strMultiRange3, str2DigitRange, arrCache, iCount, oAllNXX, strNPA, iPrefix1, iPrefix2Int, strGWType, bSkipRangeCheck)
+                Build10LevelRange(strRange1, strRange2, strMultiRange3, str2DigitRange, arrCache, iCount, oAllNXX, strNPA, iPrefix1, iPrefix2, strGWType, bSkipRangeCheck)
             Next
 
-            Build100LevelRange(strRange2, strRange3, strMultiRange2, str2DigitRange, arrCache, iCount, oAllNXX, strNPA, iPrefix1, iPrefix2Int, strGWType, bSkipRangeCheck)
+            Build100LevelRange(strRange2, strRange3, strMultiRange2, str2DigitRange, arrCache, iCount, oAllNXX, strNPA, iPrefix1, iPrefix2, strGWType, bSkipRangeCheck)
 
         Next
 
