@@ -20,8 +20,7 @@ Public Module FunctionHelper
         Dim strRuleBase As String
         Dim oReader As MySqlDataReader
 
-        strMatchString = "NOMATCH"
-        Dim oMatch As Match = Regex.Match("", strMatchString)
+        Dim oMatch As Match = Match.Empty
 
         Dim strQuery = "SELECT * FROM DialRules_Local WHERE CountryID = @CountryID"
         Dim oCmd As New MySqlCommand(strQuery, DBO)

@@ -10,7 +10,6 @@ Public Module OutputBuilder
         Dim iLocalRuleID As Integer
         Dim strRangeList As String = ""
         Dim strNumToRemove As String
-        Dim strSIPHeaderNum As String
 
         ' Every type but Raw pads the pattern with "x" so it spans ten digits after +1; Raw
         ' builds no padding.
@@ -49,7 +48,7 @@ Public Module OutputBuilder
                 ' before being joined as text.
                 strRangeList = "NumberMapIp2Tel " & iRuleNum + 11 & " = " & Chr(34) & strNamePrefix & "-" & iRuleNum + 1 & Chr(34) & ", " & Chr(34) & "+1" & strNPA & iPrefix & strRange & strRestofNumber & "#" & Chr(34) & ", " & Chr(34) & "*" & Chr(34) & ", " & Chr(34) & "*" & Chr(34) & ", " & Chr(34) & "*" & Chr(34) & ", " & Chr(34) & "*" & Chr(34) & ", 255, 255, " & iLocalRuleID & ", 0, 255, " & Chr(34) & iExtAccessNum & Chr(34) & ", " & Chr(34) & Chr(34) & ", 255, " & Chr(34) & "Any" & Chr(34) & ";" & vbCrLf
             Case "Cisco"
-                strRangeList = "" & strNamePrefix & "-" & iRuleNum + 1 & ", " & Chr(34) & "\+1" & strNPA & iPrefix & strRange & strRestofNumber & Chr(34) & vbCrLf
+                strRangeList = strNamePrefix & "-" & iRuleNum + 1 & ", " & Chr(34) & "\+1" & strNPA & iPrefix & strRange & strRestofNumber & Chr(34) & vbCrLf
             Case "Generic"
                 strRangeList = "+1" & strNPA & iPrefix & strRange & strRestofNumber
             Case "Skype4B", "MSTeams", "JSON"
